@@ -6,7 +6,7 @@ Imports System.Globalization
 Public Class frmInstaller
 
     Dim datStart As Date = Date.Now
-    Dim strSTAppsDirectory As String = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\TaldabexNet\STApps\"
+    Dim strSTAppsDirectory As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles), "TaldabexNet", "STApps") & Path.DirectorySeparatorChar
     Dim strSettings As String = ""
 
     Private Sub frmInstaller_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -155,8 +155,8 @@ Public Class frmInstaller
         Dim intIndex As Integer = strApps.IndexOf("<App>")
         Do While intIndex > -1
             'check if the file exists. If it does exist, check the last modified date. If it is today, skip update
-            If File.Exists(strSTAppsDirectory & "\" & GetItem(strApps, "App", , intIndex)) Then
-                Dim objFileInfo As New FileInfo(strSTAppsDirectory & "\" & GetItem(strApps, "App", "", intIndex))
+            If File.Exists(strSTAppsDirectory & GetItem(strApps, "App", , intIndex)) Then
+                Dim objFileInfo As New FileInfo(strSTAppsDirectory & GetItem(strApps, "App", "", intIndex))
                 If objFileInfo.LastWriteTime < Date.Today Then
                     DownloadApp(GetItem(strApps, "App", , intIndex))
                 Else
@@ -182,7 +182,7 @@ Public Class frmInstaller
         Dim strDesktop As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonDesktopDirectory)
         strShortcutTarget = "[InternetShortcut]" & vbNewLine
         strShortcutTarget = strShortcutTarget & "URL=file:///" & strSTAppsDirectory & "STApps.exe" & vbNewLine
-        File.WriteAllText(strDesktop & "\TaldabexNet Apps.url", strShortcutTarget)
+        File.WriteAllText(Path.Combine(strDesktop, "TaldabexNet Apps.url"), strShortcutTarget)
     End Sub
 
     Sub SetStatus(strMessage As String)
@@ -302,8 +302,8 @@ Public Class frmInstaller
         Dim strReturn As String = ""
         Try
             If strSettings = "" Then
-                If File.Exists(strSTAppsDirectory & "\Settings.ini") Then
-                    strSettings = File.ReadAllText(strSTAppsDirectory & "\Settings.ini")
+                If File.Exists(strSTAppsDirectory & "Settings.ini") Then
+                    strSettings = File.ReadAllText(strSTAppsDirectory & "Settings.ini")
                 End If
             End If
             strReturn = GetItem(strSettings, strKey)

@@ -7,6 +7,9 @@
 Public Class FormDriver
     Implements IDisposable
 
+    'Where frmInstaller installs: under Mono, ProgramFiles is "" and this is relative to the current folder
+    Public Shared ReadOnly InstallDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles), "TaldabexNet", "STApps")
+
     Public ReadOnly Form As frmInstaller
     Public ReadOnly Captions As New List(Of String)
     Private ReadOnly answers As Queue(Of DialogResult)

@@ -15,6 +15,18 @@ Public Class InstallerTests
     End Sub
 
     <Fact>
+    Sub StartRestoresSettingsIniOnYes()
+        Using drv As New FormDriver(DialogResult.Yes)
+            Directory.CreateDirectory(FormDriver.InstallDir)
+            File.WriteAllText(Path.Combine(FormDriver.InstallDir, "Settings.ini"), "<Settings><STServer>srv</STServer><STPort>1</STPort>" &
+                "<HTTPResLocation>res</HTTPResLocation><HTTPWebLocation>web</HTTPWebLocation><Features>f</Features></Settings>")
+            drv.Form.Show()
+            Assert.Equal({"srv", "1", "res", "web", "f"},
+                         {"txtServerAddress", "txtServerPort", "txtResUrl", "txtWebUrl", "txtFeatures"}.Select(Function(strName) drv.Ctl(strName).Text))
+        End Using
+    End Sub
+
+    <Fact>
     Sub InstallRefusesEachEmptyRequiredField()
         For Each pair In {({"txtServerAddress", "No Server Address specified"}), ({"txtServerPort", "No Server Port specified"}),
                           ({"txtResUrl", "No Res URL specified"}), ({"txtWebUrl", "No Web URL specified"})}
