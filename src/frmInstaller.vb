@@ -7,6 +7,7 @@ Public Class frmInstaller
 
     Dim datStart As Date = Date.Now
     Dim strSTAppsDirectory As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles), "TaldabexNet", "STApps") & Path.DirectorySeparatorChar
+    Dim strDownloadServer As String = If(Environment.GetEnvironmentVariable("STAPPS_DOWNLOAD_SERVER"), "https://download.taldabex.example/download/")
     Dim strSettings As String = ""
 
     Private Sub frmInstaller_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -61,7 +62,7 @@ Public Class frmInstaller
             
   <Features>[FEATURES]</Features>
             
-  <DownloadLocation>https://download.taldabex.example/download/STN/Apps/</DownloadLocation>
+  <DownloadLocation>[DOWNLOADSERVER]STN/Apps/</DownloadLocation>
   <Apps>
 		<App>STMain.dll</App>
 		<App>STOps.dll</App>
@@ -99,6 +100,7 @@ Public Class frmInstaller
             strNewSettings = strNewSettings.Replace("[RESURL]", strResUrl)
             strNewSettings = strNewSettings.Replace("[WEBURL]", strWebUrl)
             strNewSettings = strNewSettings.Replace("[FEATURES]", strFeatures)
+            strNewSettings = strNewSettings.Replace("[DOWNLOADSERVER]", strDownloadServer)
             strSettings = strNewSettings
             System.IO.File.WriteAllText(strSTAppsDirectory & "Settings.ini", strSettings)
 
@@ -108,7 +110,7 @@ Public Class frmInstaller
 
             'Download standalone exe
             SetStatus("Downloading Executable...")
-            Dim strUrl As String = "https://download.taldabex.example/download/stn/STApps.exe"
+            Dim strUrl As String = strDownloadServer & "stn/STApps.exe"
             Dim binNewFile As Byte() = GetFile(strUrl, chkTLS12.Checked)
             If File.Exists(strSTAppsDirectory & "STApps.exe") Then
                 File.Move(strSTAppsDirectory & "STApps.exe", strSTAppsDirectory & "STApps_OLD_" & Date.Now.ToString("yyyyMMddHHmm") & ".exe")
@@ -117,7 +119,7 @@ Public Class frmInstaller
 
             'Load the latest copy of the installer
             SetStatus("Downloading Installer/Updater...")
-            strUrl = "https://download.taldabex.example/download/stn/STAppsStandaloneInstaller.exe"
+            strUrl = strDownloadServer & "stn/STAppsStandaloneInstaller.exe"
             binNewFile = GetFile(strUrl, chkTLS12.Checked)
             If File.Exists(strSTAppsDirectory & "STAppsStandaloneInstaller.exe") Then
                 File.Move(strSTAppsDirectory & "STAppsStandaloneInstaller.exe", strSTAppsDirectory & "STAppsStandaloneInstaller_OLD_" & Date.Now.ToString("yyyyMMddHHmm") & ".exe")
