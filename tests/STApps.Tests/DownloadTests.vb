@@ -16,6 +16,7 @@ Public Class DownloadTests
     <Fact>
     Sub InstallWritesSettingsRegistersDownloadsAndMakesShortcut()
         Using drv As New FormDriver(DialogResult.No, DialogResult.OK)
+            Registry.ClassesRoot.DeleteSubKeyTree("stapps", False)
             drv.Form.Show()
             CType(drv.Ctl("chkTLS12"), CheckBox).Checked = True
             drv.Ctl("txtFeatures").Text = "F1"
