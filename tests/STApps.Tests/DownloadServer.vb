@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-
 ''' <summary>
 ''' Starts stubs/download-server on a free port for a test class, points the installer at it
 ''' through STAPPS_DOWNLOAD_SERVER, and ends it.
