@@ -23,7 +23,7 @@ Public Class DownloadTests
             Assert.Equal({"Restore current settings", "Installation Successful"}, drv.Captions)
             Assert.True(drv.Form.IsDisposed)
             Dim strSettings As String = File.ReadAllText(Installed("Settings.ini"))
-            For Each strPart In {"<STServer>A:mt01.zennovel.example,B:mt01.zennovel.example</STServer>", "<STPort>A:8501,B:8501</STPort>",
+            For Each strPart As String In {"<STServer>A:mt01.zennovel.example,B:mt01.zennovel.example</STServer>", "<STPort>A:8501,B:8501</STPort>",
                                  "<HTTPResLocation>https://www.zennovel.example/res/</HTTPResLocation>",
                                  "<HTTPWebLocation>https://www.zennovel.example/stw/</HTTPWebLocation>", "<Features>F1</Features>",
                                  "<DownloadLocation>" & server.Url & "STN/Apps/</DownloadLocation>"}
@@ -34,7 +34,7 @@ Public Class DownloadTests
             End Using
             Dim strServed As String() = Directory.GetFiles(server.Folder, "*.*", SearchOption.AllDirectories)
             Assert.Equal(20, strServed.Length)
-            For Each strFile In strServed
+            For Each strFile As String In strServed
                 Assert.Equal(File.ReadAllBytes(strFile), File.ReadAllBytes(Installed(Path.GetFileName(strFile))))
             Next
             Dim strShortcut As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonDesktopDirectory), "TaldabexNet Apps.url")

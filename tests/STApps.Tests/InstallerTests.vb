@@ -28,14 +28,14 @@ Public Class InstallerTests
 
     <Fact>
     Sub InstallRefusesEachEmptyRequiredField()
-        For Each pair In {({"txtServerAddress", "No Server Address specified"}), ({"txtServerPort", "No Server Port specified"}),
+        For Each strCase As String() In {({"txtServerAddress", "No Server Address specified"}), ({"txtServerPort", "No Server Port specified"}),
                           ({"txtResUrl", "No Res URL specified"}), ({"txtWebUrl", "No Web URL specified"})}
             Using drv As New FormDriver(DialogResult.No, DialogResult.OK)
                 drv.Form.Show()
-                drv.Ctl(pair(0)).Text = "  "
+                drv.Ctl(strCase(0)).Text = "  "
                 drv.Click("btnInstall")
                 Assert.Equal(2, drv.Captions.Count)
-                Assert.Contains(pair(1), drv.Ctl("lblStatus").Text)
+                Assert.Contains(strCase(1), drv.Ctl("lblStatus").Text)
                 Assert.Empty(Directory.GetFiles(".", "*Settings.ini", SearchOption.AllDirectories))
                 Assert.True(drv.Ctl("btnInstall").Enabled)
             End Using
@@ -45,8 +45,8 @@ Public Class InstallerTests
     <Fact>
     Sub GetItemGetNthItemAndGetOccurrences()
         Using drv As New FormDriver()
-            Dim frm = drv.Form
-            Dim strXml = "<Settings><STPort>8501</STPort><apps><App>A.dll</App><app>B.dll</app></apps><Box><Box>in</Box></Box></Settings>"
+            Dim frm As frmInstaller = drv.Form
+            Dim strXml As String = "<Settings><STPort>8501</STPort><apps><App>A.dll</App><app>B.dll</app></apps><Box><Box>in</Box></Box></Settings>"
             Assert.Equal("none", frm.GetItem(strXml, "Missing", "none"))
             Assert.Equal("8501", frm.GetItem(strXml, "stport"))
             Assert.Equal("<App>A.dll</App><app>B.dll</app>", frm.GetItem(strXml, "Apps"))
