@@ -112,7 +112,7 @@ Public Class frmInstaller
             SetStatus("Downloading Executable...")
             Dim strUrl As String = strDownloadServer & "stn/STApps.exe"
             Dim binNewFile As Byte() = GetFile(strUrl, chkTLS12.Checked)
-            If File.Exists(strSTAppsDirectory & "STApps.exe") Then
+            If File.Exists(strSTAppsDirectory & "STApps.exe") AndAlso Not File.Exists(strSTAppsDirectory & "STApps_OLD_" & Date.Now.ToString("yyyyMMddHHmm") & ".exe") Then
                 File.Move(strSTAppsDirectory & "STApps.exe", strSTAppsDirectory & "STApps_OLD_" & Date.Now.ToString("yyyyMMddHHmm") & ".exe")
             End If
             File.WriteAllBytes(strSTAppsDirectory & "STApps.exe", binNewFile)
@@ -121,7 +121,7 @@ Public Class frmInstaller
             SetStatus("Downloading Installer/Updater...")
             strUrl = strDownloadServer & "stn/STAppsStandaloneInstaller.exe"
             binNewFile = GetFile(strUrl, chkTLS12.Checked)
-            If File.Exists(strSTAppsDirectory & "STAppsStandaloneInstaller.exe") Then
+            If File.Exists(strSTAppsDirectory & "STAppsStandaloneInstaller.exe") AndAlso Not File.Exists(strSTAppsDirectory & "STAppsStandaloneInstaller_OLD_" & Date.Now.ToString("yyyyMMddHHmm") & ".exe") Then
                 File.Move(strSTAppsDirectory & "STAppsStandaloneInstaller.exe", strSTAppsDirectory & "STAppsStandaloneInstaller_OLD_" & Date.Now.ToString("yyyyMMddHHmm") & ".exe")
             End If
             File.WriteAllBytes(strSTAppsDirectory & "STAppsStandaloneInstaller.exe", binNewFile)
@@ -175,8 +175,10 @@ Public Class frmInstaller
         Dim key As RegistryKey = My.Computer.Registry.ClassesRoot.CreateSubKey("stapps")
         key.SetValue("URL Protocol", "")
         key.SetValue("", "URL: TaldabexNet Protocol")
-        Dim skey As RegistryKey = key.CreateSubKey("shell").CreateSubKey("open").CreateSubKey("command")
+        Dim skey As RegistryKey = key.CreateSubKey("shell\open\command")
         skey.SetValue("", """" & strSTAppsDirectory & "STApps.exe" & """ ""%1""")
+        skey.Close()
+        key.Close()
     End Sub
 
     Sub CreateDesktopShortcut()
@@ -267,6 +269,7 @@ Public Class frmInstaller
 
         Catch ex As Exception
             SetStatus("Could not download app " & strApp & " from " & strUrl & ": " & vbNewLine & ex.ToString)
+            Throw
         Finally
         End Try
 

@@ -67,11 +67,11 @@ Public Class DownloadTests
     End Sub
 
     <Fact>
-    Sub DownloadAppOfAnAppTheServerLacksSaysSoAndThrowsNothing()
+    Sub DownloadAppOfAnAppTheServerLacksSaysSoAndThrows()
         Using drv As New FormDriver()
             Directory.CreateDirectory(FormDriver.InstallDir)
             File.WriteAllText(Installed("Settings.ini"), "<Settings><DownloadLocation>" & server.Url & "STN/Apps/</DownloadLocation></Settings>")
-            drv.Form.DownloadApp("Missing.dll")
+            Assert.ThrowsAny(Of Exception)(Sub() drv.Form.DownloadApp("Missing.dll"))
             Assert.StartsWith("Could not download app Missing.dll", drv.Ctl("lblStatus").Text)
             Assert.False(File.Exists(Installed("Missing.dll")))
         End Using
