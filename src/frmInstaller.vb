@@ -198,7 +198,7 @@ Public Class frmInstaller
 
         Dim objRequest As HttpWebRequest = CType(System.Net.WebRequest.Create(strUrl), HttpWebRequest)
         objRequest.Method = "GET"
-        Dim dblByteCount As Integer = 0
+        Dim intByteCount As Integer = 0
         Dim objResponse As WebResponse = Nothing
         Dim objResponseStream As Stream = Nothing
         Dim objMemoryStream As MemoryStream = Nothing
@@ -215,7 +215,7 @@ Public Class frmInstaller
                 Do While intNumBytesReceived > 0
                     Application.DoEvents()
                     objMemoryStream.Write(binBuffer, 0, intNumBytesReceived)
-                    dblByteCount += intNumBytesReceived
+                    intByteCount += intNumBytesReceived
                     intNumBytesReceived = objResponseStream.Read(binBuffer, 0, 1024)
                 Loop
                 Return objMemoryStream.ToArray()
